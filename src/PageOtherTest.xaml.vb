@@ -167,7 +167,7 @@ Public Class PageOtherTest
             If p.Handle <> IntPtr.Zero AndAlso Not p.HasExited Then
                 ' Passing -1 for both sizes asks Windows to remove as many pages as possible from
                 ' the process's working set.
-                NativeMethods.SetProcessWorkingSetSize(p.Handle, -1, -1)
+                NativeMethods.SetProcessWorkingSetSize(p.Handle, New IntPtr(-1), New IntPtr(-1))
                 Return True
             End If
         Catch
@@ -313,7 +313,7 @@ Public Class PageOtherTest
     Public Shared Sub StartCustomDownload(Url As String, FileName As String, Optional Folder As String = Nothing)
         Dim PomeloUrl As String = Url
         Dim PomeloName As String = FileName
-        If String.IsNullOrEmpty(Folder) Then Folder = Path.GetFullPath("")
+        If String.IsNullOrEmpty(Folder) Then Folder = Path.GetFullPath(".")
         Dim PomeloPath As String = Path.Combine(Folder, PomeloName)
         Hint($"开始下载：{PomeloName}", HintType.Blue)
         RunInNewThread(
@@ -333,7 +333,7 @@ Public Class PageOtherTest
 
     Private Class NativeMethods
         <DllImport("kernel32.dll", EntryPoint:="SetProcessWorkingSetSize", SetLastError:=True)>
-        Public Shared Function SetProcessWorkingSetSize(hProcess As IntPtr, dwMinimumWorkingSetSize As Integer, dwMaximumWorkingSetSize As Integer) As Boolean
+        Public Shared Function SetProcessWorkingSetSize(hProcess As IntPtr, dwMinimumWorkingSetSize As IntPtr, dwMaximumWorkingSetSize As IntPtr) As Boolean
         End Function
     End Class
 

@@ -1,0 +1,7 @@
+Class Application
+
+    Private Sub Application_Startup() Handles Me.Startup
+        ModLanguage.Init()
+    End Sub
+
+End Class
