@@ -167,8 +167,7 @@ Public Class PageOtherTest
             If p.Handle <> IntPtr.Zero AndAlso Not p.HasExited Then
                 ' Passing -1 for both sizes asks Windows to remove as many pages as possible from
                 ' the process's working set.
-                NativeMethods.SetProcessWorkingSetSize(p.Handle, New IntPtr(-1), New IntPtr(-1))
-                Return True
+                Return NativeMethods.SetProcessWorkingSetSize(p.Handle, New IntPtr(-1), New IntPtr(-1))
             End If
         Catch
         End Try
