@@ -310,22 +310,20 @@ Public Class PageOtherTest
     ''' 下载自定义文件并进行管理
     ''' </summary>
     Public Shared Sub StartCustomDownload(Url As String, FileName As String, Optional Folder As String = Nothing)
-        Dim PomeloUrl As String = Url
-        Dim PomeloName As String = FileName
         If String.IsNullOrEmpty(Folder) Then Folder = Path.GetFullPath(".")
-        Dim PomeloPath As String = Path.Combine(Folder, PomeloName)
-        Hint($"开始下载：{PomeloName}", HintType.Blue)
+        Dim FilePath As String = Path.Combine(Folder, FileName)
+        Hint($"开始下载：{FileName}", HintType.Blue)
         RunInNewThread(
             Sub()
                 Try
                     Using wc As New WebClient()
                         ' Blocking call. It runs on the worker thread so the page stays
                         ' responsive, and the completion hint follows only a successful download.
-                        wc.DownloadFile(PomeloUrl, PomeloPath)
+                        wc.DownloadFile(Url, FilePath)
                     End Using
-                    Hint($"下载完成：{PomeloName}", HintType.Green)
+                    Hint($"下载完成：{FileName}", HintType.Green)
                 Catch ex As Exception
-                    Hint($"下载失败：{PomeloName} —— {ex.Message}", HintType.Red)
+                    Hint($"下载失败：{FileName} —— {ex.Message}", HintType.Red)
                 End Try
             End Sub, "Custom Download")
     End Sub
