@@ -234,9 +234,9 @@ Public Class PageOtherTest
             Dim LogPath = Path.GetFullPath("IXNOLOR")
             TotalBytes += DeleteOldFiles(LogPath, "Log*.txt", 3, DeletedCount)
 
-            Dim AppData = Path.GetTempPath()
+            Dim TempPath = Path.GetTempPath()
             Try
-                TotalBytes += DeleteOldFiles(Path.Combine(AppData, "IXNOLOR"), "*.*", 1, DeletedCount)
+                TotalBytes += DeleteOldFiles(Path.Combine(TempPath, "IXNOLOR"), "*.*", 1, DeletedCount)
             Catch
             End Try
 
