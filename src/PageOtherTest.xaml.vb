@@ -293,8 +293,7 @@ Public Class PageOtherTest
     ''' 获取一条随机提示
     ''' </summary>
     Public Shared Function GetRandomHint() As String
-        Dim Random As New Random()
-        Return HintPool(Random.Next(0, HintPool.Length))
+        Return HintPool(New Random().Next(0, HintPool.Length))
     End Function
 
     ''' <summary>
